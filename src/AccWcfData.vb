@@ -221,7 +221,7 @@ Public Class AccWcfData
     Private sLogPath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase + "Log"
     Private CheckInterNetAddress As String = ""
     Private _GetServerFromInternet As String = "Y"
-    Private sUpdatePath As String = "D:\Microcode\MUpdate"
+    Public sUpdatePath As String = "D:\Microcode\MUpdate"
 
     Public sServerUpdatePath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "\Microcode"
     Public sM_Web As String = ""

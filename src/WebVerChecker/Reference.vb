@@ -660,4 +660,45 @@ Namespace WebVerChecker
             End Get
         End Property
     End Class
+    
+    ''' <summary>
+    ''' The proxy of the update web service WebServicesVerChecker.asmx; callers set Url.
+    ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.17929"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Web.Services.WebServiceBindingAttribute(Name:="WebServicesVerCheckerSoap", [Namespace]:="http://tempuri.org/")>  _
+    Partial Public Class WebServicesVerChecker
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/test", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function test() As String
+            Dim results() As Object = Me.Invoke("test", New Object(-1) {})
+            Return CType(results(0),String)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/VerCheck", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function VerCheck(ByVal sKey As String, ByVal sNo1 As String, ByVal sMarketId As String, <System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary")> ByVal Bytes() As Byte, ByVal sGateWay As String, ByVal sOther() As String) As <System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary")> Byte()
+            Dim results() As Object = Me.Invoke("VerCheck", New Object() {sKey, sNo1, sMarketId, Bytes, sGateWay, sOther})
+            Return CType(results(0),Byte())
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/FileLength", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function FileLength(ByVal sBz As String, ByVal sFile As String) As Long
+            Dim results() As Object = Me.Invoke("FileLength", New Object() {sBz, sFile})
+            Return CType(results(0),Long)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/DownloadFileBybyte", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function DownloadFileBybyte(ByVal sBz As String, ByVal sFile As String, ByVal buffer As Long, ByVal n As Long) As <System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary")> Byte()
+            Dim results() As Object = Me.Invoke("DownloadFileBybyte", New Object() {sBz, sFile, buffer, n})
+            Return CType(results(0),Byte())
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetAccessDset", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetAccessDset(ByVal sSql() As String, ByVal sTableName() As String) As System.Data.DataSet
+            Dim results() As Object = Me.Invoke("GetAccessDset", New Object() {sSql, sTableName})
+            Return CType(results(0),System.Data.DataSet)
+        End Function
+    End Class
 End Namespace
