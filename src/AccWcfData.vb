@@ -297,7 +297,7 @@ Public Class AccWcfData
         Try
             Dim dWcf As DataTable
             dWcf = createVerTab()
-            Call GetLocalVerFile(dWcf, sUpdatePath & "\Update")
+            Call GetLocalVerFile(dWcf, sUpdatePath & "\update")
             Dim bytecompress As Byte()
             Dim bytetemp As Byte() = ZipDataTable(dWcf)
             bytecompress = RIp.RAcess.VerCheck(bz, No1, P_MarketId, bytetemp, GateWay, Nothing)
@@ -336,7 +336,7 @@ Public Class AccWcfData
 
             Dim dWcf As DataTable
             dWcf = createVerTab()
-            Call GetLocalVerFile(dWcf, sUpdatePath & "\Update")
+            Call GetLocalVerFile(dWcf, sUpdatePath & "\update")
 
             Dim bytecompress As Byte()
             Dim bytetemp As Byte() = ZipDataTable(dWcf)
@@ -403,7 +403,7 @@ Public Class AccWcfData
         Try
             Dim dWcf As DataTable
             dWcf = createVerTab()
-            Call GetLocalVerFile(dWcf, sUpdatePath & "\Update")
+            Call GetLocalVerFile(dWcf, sUpdatePath & "\update")
             Dim bytecompress As Byte()
             Dim bytetemp As Byte() = ZipDataTable(dWcf)
             bytecompress = myCodsClient.VerCheck(bz, No1, P_MarketId, bytetemp, GateWay, Nothing)
@@ -479,8 +479,8 @@ Public Class AccWcfData
                 If My.Computer.FileSystem.FileExists(sUPdatePath & "\update\" & sMode & "\" & sOldFile) Then
                     My.Computer.FileSystem.DeleteFile(sUPdatePath & "\update\" & sMode & "\" & sOldFile)
                 End If
-                If My.Computer.FileSystem.FileExists(sUPdatePath & "\can\" & sMode & "\" & sOldFile) Then
-                    My.Computer.FileSystem.DeleteFile(sUPdatePath & "\can\" & sMode & "\" & sOldFile)
+                If My.Computer.FileSystem.FileExists(sUPdatePath & "\Can\" & sMode & "\" & sOldFile) Then
+                    My.Computer.FileSystem.DeleteFile(sUPdatePath & "\Can\" & sMode & "\" & sOldFile)
                 End If
             End If
         End If
@@ -650,8 +650,8 @@ Public Class AccWcfData
                 If My.Computer.FileSystem.FileExists(sUPdatePath & "\update\" & sMode & "\" & sOldFile) Then
                     My.Computer.FileSystem.DeleteFile(sUPdatePath & "\update\" & sMode & "\" & sOldFile)
                 End If
-                If My.Computer.FileSystem.FileExists(sUPdatePath & "\can\" & sMode & "\" & sOldFile) Then
-                    My.Computer.FileSystem.DeleteFile(sUPdatePath & "\can\" & sMode & "\" & sOldFile)
+                If My.Computer.FileSystem.FileExists(sUPdatePath & "\Can\" & sMode & "\" & sOldFile) Then
+                    My.Computer.FileSystem.DeleteFile(sUPdatePath & "\Can\" & sMode & "\" & sOldFile)
                 End If
             End If
         End If
@@ -802,7 +802,7 @@ Public Class AccWcfData
     End Function
     Private Function IsInsideFolder(ByVal sBase As String, ByVal sTarget As String) As Boolean
         Try
-            Dim sFullBase As String = Path.GetFullPath(sBase).TrimEnd("\"c, "/"c) & "\"
+            Dim sFullBase As String = Path.GetFullPath(sBase).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
             Dim sFullTarget As String = Path.GetFullPath(sTarget)
             Return sFullTarget.StartsWith(sFullBase, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
