@@ -14,7 +14,7 @@ Namespace Global.VerTools
         End Sub
 
         Public Shared Sub GetLocalVerFile_Single(ByVal dTable As DataTable, ByVal sExeMode As String)
-            Dim sModePath As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "update\" & sExeMode
+            Dim sModePath As String = Path.Combine(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase, "update", sExeMode)
             If Directory.Exists(sModePath) Then AddModeFiles(dTable, sModePath, sExeMode)
         End Sub
 
