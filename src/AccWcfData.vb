@@ -824,7 +824,7 @@ Public Class AccWcfData
     Public Function getServerDateTime() As Date
         StartLogin()
         If myCodsClient Is Nothing Then
-            Return ""
+            Return Nothing
         End If
         Try
             Dim dNowDate As DateTime
@@ -839,7 +839,7 @@ Public Class AccWcfData
                 WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message)
             End If
 
-            Return ""
+            Return Nothing
         Finally
             CloseClient()
         End Try

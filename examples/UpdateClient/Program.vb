@@ -15,5 +15,6 @@ Module Program
                 Console.WriteLine(sFile)
             Next
         End If
+        Console.WriteLine("Server time: " & oClient.getServerDateTime().ToString("yyyy-MM-dd HH:mm:ss"))
     End Sub
 End Module

@@ -35,23 +35,17 @@ Namespace Global.VerTools
         Public Shared Sub CheckUpdate(ByVal dTable As DataTable, ByVal sPath As String, ByVal sNo1 As String, ByVal sKey As String)
             Dim dServer As DataTable = dTable.Clone()
             GetLocalVerFile(dServer, sPath)
-            Dim lHeld As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-            For Each dRow As DataRow In dTable.Rows
-                lHeld.Add(dRow("mode").ToString() & "\" & dRow("oldfile").ToString())
-            Next
-            Dim lServer As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-            For Each dRow As DataRow In dServer.Rows
-                lServer.Add(dRow("mode").ToString() & "\" & dRow("oldfile").ToString())
-            Next
+            Dim lHeld As New HashSet(Of String)(dTable.Select().Select(Function(r) FileKey(r)), StringComparer.OrdinalIgnoreCase)
+            Dim lServer As New HashSet(Of String)(dServer.Select().Select(Function(r) FileKey(r)), StringComparer.OrdinalIgnoreCase)
             For Each dRow As DataRow In dTable.Select()
-                If lServer.Contains(dRow("mode").ToString() & "\" & dRow("oldfile").ToString()) Then
+                If lServer.Contains(FileKey(dRow)) Then
                     dTable.Rows.Remove(dRow)
                 Else
                     dRow("op") = "DEL"
                 End If
             Next
             For Each dRow As DataRow In dServer.Rows
-                If Not lHeld.Contains(dRow("mode").ToString() & "\" & dRow("oldfile").ToString()) Then
+                If Not lHeld.Contains(FileKey(dRow)) Then
                     Dim dNew As DataRow = dTable.NewRow()
                     dNew("mode") = dRow("mode")
                     dNew("newfile") = dRow("oldfile")
@@ -59,5 +53,9 @@ Namespace Global.VerTools
                 End If
             Next
         End Sub
+
+        Private Shared Function FileKey(ByVal dRow As DataRow) As String
+            Return dRow("mode").ToString() & "\" & dRow("oldfile").ToString()
+        End Function
     End Class
 End Namespace
