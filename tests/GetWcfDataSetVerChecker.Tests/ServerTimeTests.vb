@@ -52,7 +52,7 @@ Public Class ServerTimeTests
 
     <Fact>
     Public Sub GetIP4FindsTheFirstAddress()
-        Assert.Equal("10.1.2.3", AccWcfData.GetIP4("net.tcp://10.1.2.3:42222/a 127.0.0.1"))
+        Assert.Equal("198.51.100.7", AccWcfData.GetIP4("net.tcp://198.51.100.7:42222/a 127.0.0.1"))
         Assert.Equal("", AccWcfData.GetIP4("www.update.example:8085"))
     End Sub
 End Class
