@@ -28,9 +28,6 @@ Namespace Global.MicrocodeShared
                         Do While nEnd < lLines.Count AndAlso Not lLines(nEnd).Trim().StartsWith("[")
                             nEnd += 1
                         Loop
-                        Do While nEnd > nSection + 1 AndAlso lLines(nEnd - 1).Trim() = ""
-                            nEnd -= 1
-                        Loop
                         lLines.Insert(nEnd, sKey & "=" & sValue)
                     Else
                         lLines.Add("[" & sSection & "]")

@@ -111,10 +111,7 @@ Public Class ClientUpdateTests
     Public Sub RowsWhoseFilesLeaveTheUpdateFolderAreRefused()
         Dim sOutside As String = Path.Combine(sRoot, "keep.txt")
         File.WriteAllText(sOutside, "keep")
-        Dim dRows As New DataTable
-        For Each sColumn As String In {"mode", "oldfile", "newfile", "op", "other"}
-            dRows.Columns.Add(sColumn, GetType(String))
-        Next
+        Dim dRows As DataTable = ServerVerCheckTests.VerTable()
         dRows.Rows.Add("APP", "..\..\..\keep.txt", "", "DEL")
         dRows.Rows.Add("APP", "", "..\..\..\x.upd", "")
 

@@ -14,11 +14,16 @@ Public Class ServerVerCheckTests
         File.WriteAllText(Path.Combine(sFolder, sName), sName)
     End Sub
 
-    Private Shared Function ClientTable(ByVal ParamArray sFiles() As String) As Byte()
+    Friend Shared Function VerTable() As DataTable
         Dim dTable As New DataTable
         For Each sColumn As String In {"mode", "oldfile", "newfile", "op", "other"}
             dTable.Columns.Add(sColumn, GetType(String))
         Next
+        Return dTable
+    End Function
+
+    Private Shared Function ClientTable(ByVal ParamArray sFiles() As String) As Byte()
+        Dim dTable As DataTable = VerTable()
         For Each sFile As String In sFiles
             dTable.Rows.Add(sFile.Split("\"c)(0), sFile.Split("\"c)(1))
         Next
