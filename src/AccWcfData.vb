@@ -897,12 +897,12 @@ Public Class AccWcfData
         If Not myCodsClient Is Nothing Then
             Try
                 myCodsClient.Close()
+                myCodsClient.ChannelFactory.Close()
+                myCodsClient.InnerChannel.Close()
+                myCodsClient.Abort()
             Catch ex As Exception
             End Try
 
-            myCodsClient.ChannelFactory.Close()
-            myCodsClient.InnerChannel.Close()
-            myCodsClient.Abort()
             myCodsClient = Nothing
         End If
     End Sub

@@ -12,7 +12,7 @@ Public Class ServerTimeTests
     End Sub
 
     Private Function NewClient(ByVal ParamArray sSettings() As String) As AccWcfData
-        File.WriteAllLines(sIni, {"[wcf]", "ServerIp=127.0.0.1", "RemoteServerVerChecker="}.Concat(sSettings))
+        File.WriteAllLines(sIni, {"[wcf]"}.Concat(sSettings).Concat({"ServerIp=127.0.0.1", "RemoteServerVerChecker="}))
         Dim oClient As New AccWcfData(sIni)
         AddHandler oClient.UpdateState, Sub(sState, sNote, nAll, nNow) lStates.Add(sNote)
         Return oClient
@@ -26,6 +26,18 @@ Public Class ServerTimeTests
 
         Assert.InRange(oClient.getServerDateTime(), Date.Now.AddMinutes(-1), Date.Now)
         Assert.True(bRaised)
+        Assert.Equal("net.tcp://127.0.0.1:42222/WcfVerCherker", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnreachableLanServerTakesTheFailureBranches()
+        Dim oDown As AccWcfData = NewClient("P_MarketId=1001", "GetServerFromInternet=N", "ServerIp=127.0.0.2")
+        oDown.GetUPdate()
+        Assert.Contains("内网服务器登陆不成功!!...", lStates)
+        Assert.Equal(Nothing, oDown.getServerDateTime())
+
+        Dim oStale As AccWcfData = NewClient("P_MarketId=1001", "GetServerFromInternet=Y", "RemoteServerVerChecker=net.tcp://127.0.0.2:42222/WcfVerCherker")
+        Assert.InRange(oStale.getServerDateTime(), Date.Now.AddMinutes(-1), Date.Now)
         Assert.Equal("net.tcp://127.0.0.1:42222/WcfVerCherker", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
     End Sub
 
