@@ -117,9 +117,10 @@ Public Class VerCheckerHost
         Try
             If sPath.EndsWith("/getipserver.aspx") Then
                 oContext.Response.ContentType = "text/plain; charset=utf-8"
-                Dim sMarket As String = If(oContext.Request.QueryString("marketid"), "").Replace("'", "''")
+                Dim dMarket As New DataTable()
+                dMarket.ReadXml(Path.Combine(sData, "market1.xml"))
                 If oContext.Request.QueryString("Command") = "Get_UpdateServer" AndAlso
-                    GetAccessDset({"select * from market1 where marketid='" & sMarket & "'"}, {"T1"}).Tables(0).Rows.Count > 0 Then
+                    dMarket.Select().Any(Function(r) r("marketid").ToString() = oContext.Request.QueryString("marketid")) Then
                     sBody = "http://127.0.0.1:" & nPort & "/WebServicesVerChecker.asmx"
                 End If
             ElseIf sPath.EndsWith(".asmx") Then
