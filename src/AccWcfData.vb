@@ -282,6 +282,7 @@ Public Class AccWcfData
 
         Catch ex As Exception
             WriteFile("【GetUPdate】" & vbCrLf & ex.Message)
+            sreturn = "发生错误不能升级!!"
             Return Nothing
         Finally
             CloseClient()
@@ -829,7 +830,7 @@ Public Class AccWcfData
         Try
             Dim dNowDate As DateTime
             dNowDate = myCodsClient.getSystemDateTime()
-            RaiseEvent JlDate(Date.Now)
+            RaiseEvent JlDate(dNowDate)
             CloseClient()
             Return dNowDate
         Catch ex As Exception
