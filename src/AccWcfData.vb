@@ -150,7 +150,7 @@ Public Class AccWcfData
     Private Function StartLoginByLocal(Optional ByVal sMode As String = "") As Boolean
         Dim bFlag As Boolean = False
         Dim sRemoteServer As String = ""
-        sRemoteServer = "net.tcp://" + ServerIp + ":42222/WcfVerCherker"
+        sRemoteServer = "net.tcp://" & ServerIp & ":" & WcfPort & "/" & WcfInstance
         RaiseEvent UpdateState("", "正在登陆内网升级服务..." & sRemoteServer, -1, -1)
         WriteFile("verchecker--->使用(Local -> lanend 模式):" & sRemoteServer)
         bFlag = LoginServer(sRemoteServer, "本地保留", sMode)
@@ -853,7 +853,7 @@ Public Class AccWcfData
         Try
             serviceNetTcpBinding.Security.Mode = SecurityMode.None
             serviceNetTcpBinding.ReaderQuotas.MaxArrayLength = Integer.MaxValue
-            serviceNetTcpBinding.MaxReceivedMessageSize = 2147483647
+            serviceNetTcpBinding.MaxReceivedMessageSize = Integer.MaxValue
             serviceNetTcpBinding.ReaderQuotas.MaxStringContentLength = Integer.MaxValue
             serviceNetTcpBinding.ReaderQuotas.MaxBytesPerRead = Integer.MaxValue
             serviceNetTcpBinding.ReaderQuotas.MaxDepth = 32

@@ -26,7 +26,7 @@ Public Class ServerTimeTests
 
         Assert.InRange(oClient.getServerDateTime(), Date.Now.AddMinutes(-1), Date.Now)
         Assert.True(bRaised)
-        Assert.Equal("net.tcp://127.0.0.1:42222/WcfVerCherker", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
+        Assert.Equal(VerCheckerServer.VerCheckerHost.WcfAddress, GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
     End Sub
 
     <Fact>
@@ -38,13 +38,13 @@ Public Class ServerTimeTests
 
         Dim oStale As AccWcfData = NewClient("P_MarketId=1001", "GetServerFromInternet=Y", "RemoteServerVerChecker=net.tcp://127.0.0.2:42222/WcfVerCherker")
         Assert.InRange(oStale.getServerDateTime(), Date.Now.AddMinutes(-1), Date.Now)
-        Assert.Equal("net.tcp://127.0.0.1:42222/WcfVerCherker", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
+        Assert.Equal(VerCheckerServer.VerCheckerHost.WcfAddress, GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
     End Sub
 
     <Fact>
     Public Sub ServerTimeThroughTheResolversOnlyForAKnownMarket()
         Assert.InRange(NewClient("P_MarketId=1001", "GetServerFromInternet=Y").getServerDateTime(), Date.Now.AddMinutes(-1), Date.Now)
-        Assert.Equal("net.tcp://127.0.0.1:42222/WcfVerCherker", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
+        Assert.Equal(VerCheckerServer.VerCheckerHost.WcfAddress, GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", ""))
 
         Assert.Equal(Nothing, NewClient("P_MarketId=nosuch", "GetServerFromInternet=Y").getServerDateTime())
         Assert.Equal("", GetS.RIni(sIni, "wcf", "RemoteServerVerChecker", "x"))
