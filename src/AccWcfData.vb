@@ -18,15 +18,13 @@ Public Class AccWcfData
     Public Function VerCheckFromDream2(ByVal sKey As String, ByVal sNo1 As String, ByVal sMarkid_Id As String, ByVal Bytes() As Byte, ByVal sOther() As String) As Byte()
         Try
             WriteFile("VerCheckFromDream2:解压升级表")
-            Dim bTempBytes() As Byte
             Dim bytecompress() As Byte
             Dim dStemp As DataTable = UnZipDataTable(Bytes)
 
             WriteFile("VerCheckFromDream2:进行版本比较" & sUpdatePath & "\update " & sNo1 & " " & sKey)
             CheckUpdate(dStemp, sUpdatePath & "\update", sNo1, sKey)
             If dStemp.Rows.Count > 0 Then
-                bTempBytes = ZipDataTable(dStemp)
-                bytecompress = bTempBytes
+                bytecompress = ZipDataTable(dStemp)
             Else
                 bytecompress = System.Text.Encoding.Default.GetBytes("N")
             End If
@@ -59,9 +57,7 @@ Public Class AccWcfData
 
     Public Shared Function GetIP4(ByVal sUrl As String) As String
         Dim reg As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\b\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}\b")
-        Dim sip As String
-        sip = reg.Match(sUrl).Value
-        Return sip
+        Return reg.Match(sUrl).Value
     End Function
     Private Function StartLoginWebV2(ByVal sUpdateUrl As String) As Boolean
         RaiseEvent UpdateState("", "开始登陆升级服务器", -1, -1)
@@ -129,8 +125,7 @@ Public Class AccWcfData
             webResponse = req.GetResponse()
             responsestream = webResponse.GetResponseStream()
             sWebSite = New StreamReader(responsestream)
-            Dim mDataStr As String = sWebSite.ReadToEnd
-            Return mDataStr
+            Return sWebSite.ReadToEnd
         Catch ex As Exception
             WriteFile("verchecker---->【西部数码(示例)】;http://www.update.example/remoteaccess.asmx;出现错误" & vbCrLf & ex.Message)
             RaiseEvent UpdateState("", "【西部数码(示例)】;http://www.update.example/remoteaccess.asmx;出现错误" & vbCrLf & ex.Message, -1, -1)
@@ -1107,8 +1102,7 @@ Public Class AccWcfData
         Return sNewPath
     End Function
     Private Function ReplaceExp(ByVal srcstr, ByVal patrn, ByVal replStr) As String
-        Dim reg As Regex = New Regex("", RegexOptions.IgnoreCase)
-        Return reg.Replace(srcstr, patrn, replStr, RegexOptions.IgnoreCase)
+        Return Regex.Replace(srcstr, patrn, replStr, RegexOptions.IgnoreCase)
     End Function
     Private Sub WriteFile(ByVal sString As String, Optional ByVal sMode As String = "APP")
         Dim sr As StreamWriter = Nothing
