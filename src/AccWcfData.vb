@@ -499,11 +499,11 @@ Public Class AccWcfData
             End If
         End If
     End Sub
-    Private Function DownLoadFileFromWeb(ByVal sBz As String, ByVal sPath As String, ByVal sFile As String, ByVal sSaveFileName As String, ByVal buffer As Long, ByVal sXx As String) As Boolean
+    Private Function DownLoadFileFromWeb(ByVal sBz As String, ByVal sPath As String, ByVal sFile As String, ByVal sSaveFileName As String, ByVal buffer As Long, ByVal sNote As String) As Boolean
         Dim bytecompress As Byte()
         Dim fs As FileStream = Nothing
 
-        Dim sLength As Long = -1
+        Dim nLength As Long = -1
         Dim sDownServer As String = ""
         If UCase(GateWay) = "END" Then
             sDownServer = P_MarketId & "\" & sBz
@@ -511,8 +511,8 @@ Public Class AccWcfData
             sDownServer = sBz
         End If
         WriteFile("VerChecker-------->下载进行中" & sFile & "  " & sSaveFileName)
-        sLength = CreateDownLoadFileFromWeb(sDownServer, sPath, sSaveFileName)
-        If sLength = -1 Then
+        nLength = CreateDownLoadFileFromWeb(sDownServer, sPath, sSaveFileName)
+        If nLength = -1 Then
             Return False
         End If
         Dim n As Long = 1
@@ -531,7 +531,7 @@ Public Class AccWcfData
                 End If
                 i += bytecompress.Length
                 fs.Write(bytecompress, 0, bytecompress.Length)
-                RaiseEvent UpdateState("DOWNLOAD", "正在下载!->" & sFile, sLength, i)
+                RaiseEvent UpdateState("DOWNLOAD", "正在下载!->" & sFile, nLength, i)
                 n = n + 1
                 System.Threading.Thread.Sleep(nSleep)
                 If bytecompress.Length < buffer + 1 Then
@@ -675,11 +675,11 @@ Public Class AccWcfData
             End If
         End If
     End Sub
-    Private Function DownLoadFile(ByVal sBz As String, ByVal sPath As String, ByVal sFile As String, ByVal sSaveFileName As String, ByVal buffer As Long, ByVal sXx As String) As Boolean
+    Private Function DownLoadFile(ByVal sBz As String, ByVal sPath As String, ByVal sFile As String, ByVal sSaveFileName As String, ByVal buffer As Long, ByVal sNote As String) As Boolean
         Dim bytecompress As Byte()
         Dim fs As FileStream = Nothing
         Dim n As Long = 1
-        Dim sLength As Long = -1
+        Dim nLength As Long = -1
         Dim i As Long = 0
         Dim sDownServer As String = ""
         If UCase(GateWay) = "END" Then
@@ -687,8 +687,8 @@ Public Class AccWcfData
         Else
             sDownServer = sBz
         End If
-        sLength = CreateDownLoadFile(sDownServer, sPath, sSaveFileName)
-        If sLength = -1 Then
+        nLength = CreateDownLoadFile(sDownServer, sPath, sSaveFileName)
+        If nLength = -1 Then
             Return False
         End If
         Try
@@ -705,7 +705,7 @@ Public Class AccWcfData
                 End If
                 i += bytecompress.Length
                 fs.Write(bytecompress, 0, bytecompress.Length)
-                RaiseEvent UpdateState("DOWNLOAD", "正在下载!->" & sFile, sLength, i)
+                RaiseEvent UpdateState("DOWNLOAD", "正在下载!->" & sFile, nLength, i)
                 n = n + 1
                 System.Threading.Thread.Sleep(nSleep)
                 If bytecompress.Length < buffer + 1 Then
@@ -1094,9 +1094,9 @@ Public Class AccWcfData
     Private ServerMode As String = ""
     Private ServerNy As String = ""
     Private ServerTime As String = ""
-    Private Function ReplPath(ByVal sFile As String, Optional ByVal dReplSystemPatha As Boolean = True) As String
+    Private Function ReplPath(ByVal sFile As String, Optional ByVal bReplSystemPath As Boolean = True) As String
         Dim sNewPath As String = sFile
-        If dReplSystemPatha Then
+        If bReplSystemPath Then
             sNewPath = ReplaceExp(sNewPath, "@path/", System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase)
         End If
         Return sNewPath
