@@ -144,20 +144,20 @@ Public Class VerCheckerHost
         Dim oDoc As New XmlDocument()
         oDoc.Load(oRequest)
         Dim oCall As XmlElement = oDoc.GetElementsByTagName("Body", SoapNs)(0).SelectSingleNode("*")
-        Dim P As Func(Of String, String) = Function(sName) oCall(sName, oCall.NamespaceURI)?.InnerText
-        Dim A As Func(Of String, String()) = Function(sName) oCall(sName, oCall.NamespaceURI)?.ChildNodes.Cast(Of XmlNode)().Select(Function(x) x.InnerText).ToArray()
+        Dim ParamText As Func(Of String, String) = Function(sName) oCall(sName, oCall.NamespaceURI)?.InnerText
+        Dim ParamTexts As Func(Of String, String()) = Function(sName) oCall(sName, oCall.NamespaceURI)?.ChildNodes.Cast(Of XmlNode)().Select(Function(x) x.InnerText).ToArray()
         Dim oResult As Object
         Select Case oCall.LocalName
             Case "test"
                 oResult = "OK"
             Case "VerCheck"
-                oResult = VerCheck(P("sKey"), P("sNo1"), P("sMarketId"), Convert.FromBase64String(P("Bytes")), P("sGateWay"), A("sOther"))
+                oResult = VerCheck(ParamText("sKey"), ParamText("sNo1"), ParamText("sMarketId"), Convert.FromBase64String(ParamText("Bytes")), ParamText("sGateWay"), ParamTexts("sOther"))
             Case "FileLength"
-                oResult = FileLength("END", P("sBz"), P("sFile"))
+                oResult = FileLength("END", ParamText("sBz"), ParamText("sFile"))
             Case "DownloadFileBybyte"
-                oResult = DownloadFileBybyte("END", P("sBz"), P("sFile"), CLng(P("buffer")), CLng(P("n")))
+                oResult = DownloadFileBybyte("END", ParamText("sBz"), ParamText("sFile"), CLng(ParamText("buffer")), CLng(ParamText("n")))
             Case "GetAccessDset"
-                oResult = GetAccessDset(A("sSql"), A("sTableName"))
+                oResult = GetAccessDset(ParamTexts("sSql"), ParamTexts("sTableName"))
             Case Else
                 Throw New NotSupportedException("No such method: " & oCall.LocalName)
         End Select
